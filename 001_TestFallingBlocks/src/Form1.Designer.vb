@@ -303,7 +303,7 @@ Partial Class Form1
         Me.fallingblocksShapeShape6.FallingBlocksColor = System.Drawing.Color.Red
         Me.fallingblocksShapeShape6.Location = New System.Drawing.Point(224, 12)
         Me.fallingblocksShapeShape6.Name = "fallingblocksShapeShape6"
-        Me.fallingblocksShapeShape6.ShapeType = FallingBlocks.FallingBlocksShapeType.Triangle
+        Me.fallingblocksShapeShape6.ShapeType = FallingBlocks.FallingBlocksShapeType._2x3
         Me.fallingblocksShapeShape6.Size = New System.Drawing.Size(75, 50)
         Me.fallingblocksShapeShape6.TabIndex = 1
         Me.fallingblocksShapeShape6.TabStop = False
@@ -353,7 +353,7 @@ Partial Class Form1
         Me.fallingBlocksShape1.FallingBlocksColor = System.Drawing.Color.Khaki
         Me.fallingBlocksShape1.Location = New System.Drawing.Point(115, 180)
         Me.fallingBlocksShape1.Name = "fallingBlocksShape1"
-        Me.fallingBlocksShape1.ShapeType = FallingBlocks.FallingBlocksShapeType.T
+        Me.fallingBlocksShape1.ShapeType = FallingBlocks.FallingBlocksShapeType._Zig
         Me.fallingBlocksShape1.Size = New System.Drawing.Size(75, 50)
         Me.fallingBlocksShape1.TabIndex = 7
         Me.fallingBlocksShape1.TabStop = False
@@ -366,7 +366,7 @@ Partial Class Form1
         Me.fallingblocksShapeShape12.FallingBlocksColor = System.Drawing.Color.Lime
         Me.fallingblocksShapeShape12.Location = New System.Drawing.Point(24, 16)
         Me.fallingblocksShapeShape12.Name = "fallingblocksShapeShape12"
-        Me.fallingblocksShapeShape12.ShapeType = FallingBlocks.FallingBlocksShapeType.I
+        Me.fallingblocksShapeShape12.ShapeType = FallingBlocks.FallingBlocksShapeType._1x3
         Me.fallingblocksShapeShape12.Size = New System.Drawing.Size(75, 25)
         Me.fallingblocksShapeShape12.TabIndex = 6
         Me.fallingblocksShapeShape12.TabStop = False
@@ -379,7 +379,7 @@ Partial Class Form1
         Me.fallingblocksShapeShape11.FallingBlocksColor = System.Drawing.Color.Red
         Me.fallingblocksShapeShape11.Location = New System.Drawing.Point(24, 168)
         Me.fallingblocksShapeShape11.Name = "fallingblocksShapeShape11"
-        Me.fallingblocksShapeShape11.ShapeType = FallingBlocks.FallingBlocksShapeType.Triangle
+        Me.fallingblocksShapeShape11.ShapeType = FallingBlocks.FallingBlocksShapeType._2x3
         Me.fallingblocksShapeShape11.Size = New System.Drawing.Size(75, 50)
         Me.fallingblocksShapeShape11.TabIndex = 5
         Me.fallingblocksShapeShape11.TabStop = False
@@ -392,7 +392,7 @@ Partial Class Form1
         Me.fallingblocksShapeShape9.FallingBlocksColor = System.Drawing.Color.HotPink
         Me.fallingblocksShapeShape9.Location = New System.Drawing.Point(103, 100)
         Me.fallingblocksShapeShape9.Name = "fallingblocksShapeShape9"
-        Me.fallingblocksShapeShape9.ShapeType = FallingBlocks.FallingBlocksShapeType.S
+        Me.fallingblocksShapeShape9.ShapeType = FallingBlocks.FallingBlocksShapeType.Z
         Me.fallingblocksShapeShape9.Size = New System.Drawing.Size(75, 50)
         Me.fallingblocksShapeShape9.TabIndex = 3
         Me.fallingblocksShapeShape9.TabStop = False
@@ -405,7 +405,7 @@ Partial Class Form1
         Me.fallingblocksShapeShape10.FallingBlocksColor = System.Drawing.Color.Yellow
         Me.fallingblocksShapeShape10.Location = New System.Drawing.Point(24, 317)
         Me.fallingblocksShapeShape10.Name = "fallingblocksShapeShape10"
-        Me.fallingblocksShapeShape10.ShapeType = FallingBlocks.FallingBlocksShapeType.O
+        Me.fallingblocksShapeShape10.ShapeType = FallingBlocks.FallingBlocksShapeType._3x2
         Me.fallingblocksShapeShape10.Size = New System.Drawing.Size(75, 50)
         Me.fallingblocksShapeShape10.TabIndex = 4
         Me.fallingblocksShapeShape10.TabStop = False
@@ -431,7 +431,7 @@ Partial Class Form1
         Me.fallingblocksShapeShape7.FallingBlocksColor = System.Drawing.Color.Aqua
         Me.fallingblocksShapeShape7.Location = New System.Drawing.Point(24, 112)
         Me.fallingblocksShapeShape7.Name = "fallingblocksShapeShape7"
-        Me.fallingblocksShapeShape7.ShapeType = FallingBlocks.FallingBlocksShapeType.Square
+        Me.fallingblocksShapeShape7.ShapeType = FallingBlocks.FallingBlocksShapeType._2x2
         Me.fallingblocksShapeShape7.Size = New System.Drawing.Size(50, 50)
         Me.fallingblocksShapeShape7.TabIndex = 1
         Me.fallingblocksShapeShape7.TabStop = False

@@ -74,7 +74,7 @@ Public Class Form1
 
 	Private Sub rbBall_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbBall.CheckedChanged
 		If rbBall.Checked Then
-			fallingblocksShapeBoard2.CellShape = CellShapeType.Ball
+			fallingblocksShapeBoard2.CellShape = CellShapeType.Circle
 		End If
 		fallingblocksShapeBoard2.FallingBlocksSetFocus()
 	End Sub

@@ -382,6 +382,9 @@ Public Class FallingBlocksBoard
             initBoard()
         End Set
     End Property
+    Public Sub New()
+        Me.New(New Size(10, 20), 25)
+    End Sub
     Public Sub New(ByVal size As Size, ByVal blocksize As Integer)
         'To prevent flicker
         Me.SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.UserPaint Or ControlStyles.DoubleBuffer _

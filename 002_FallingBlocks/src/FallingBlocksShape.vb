@@ -225,6 +225,19 @@ Partial Public Class FallingBlocksShape
         MyBase.OnCreateControl()
     End Sub
 
+    ''' <summary>
+    ''' Sets the size in cells from the points: the largest X + 1 by the largest Y + 1.
+    ''' </summary>
+    Friend Sub recalculate_size()
+        Dim w As Integer = 0
+        Dim h As Integer = 0
+        For Each p As Point In _points
+            w = Math.Max(w, p.X + 1)
+            h = Math.Max(h, p.Y + 1)
+        Next
+        _shapesize = New Size(w, h)
+    End Sub
+
 
     Friend Function Clone() As FallingBlocksShape
         ' The clone gets the same points array instance, so changing an element changes both

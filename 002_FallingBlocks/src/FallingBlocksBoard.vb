@@ -892,6 +892,41 @@ Public Class FallingBlocksBoard
 
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     ''' <summary>
+    ''' Turns the shape a quarter clockwise around its pivot, whose cell stays where it is
+    ''' </summary>
+    ''' <param name="ts">The shape to turn</param>
+    Private Function Rotate(ByVal ts As FallingBlocksShape) As FallingBlocksShape
+        If ts.FallingBlocksPivot = FallingBlocksShape.NoPivot Then Return ts
+        ' Clone shares the points array, so the turned points go into a new one.
+        Dim _shape As FallingBlocksShape = ts.Clone
+        Dim pv As Point = ts.FallingBlocksPivot
+        Dim pts As Point() = New Point(ts.FallingBlocksPoints.Length - 1) {}
+        Dim minx As Integer = Integer.MaxValue
+        Dim miny As Integer = Integer.MaxValue
+        For i As Integer = 0 To pts.Length - 1
+            Dim p As Point = ts.FallingBlocksPoints(i)
+            pts(i) = New Point(pv.X - (p.Y - pv.Y), pv.Y + (p.X - pv.X))
+            minx = Math.Min(minx, pts(i).X)
+            miny = Math.Min(miny, pts(i).Y)
+        Next
+        ' The points are shifted to start at 0, and the location moves the other way by the same
+        ' number of cells.
+        For i As Integer = 0 To pts.Length - 1
+            pts(i).Offset(-minx, -miny)
+        Next
+        _shape.FallingBlocksPoints = pts
+        _shape.FallingBlocksPivot = New Point(pv.X - minx, pv.Y - miny)
+        _shape.Location = New Point(ts.Left + minx * _blocksize, ts.Top + miny * _blocksize)
+        If IsValidPosition(_shape) = False Then Return ts
+        If SoundOn Then
+            Dim player As MciPlayer = GetSoundPlayer(AnimationType.Rotate)
+            If Not player Is Nothing Then player.PlayFromStart()
+        End If
+        Return _shape
+    End Function
+
+    '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
+    ''' <summary>
     ''' Moves the shape down by one pixel
     ''' </summary>
     ''' <param name="ts">The shape to move down</param>

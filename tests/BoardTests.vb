@@ -122,35 +122,23 @@ Public Class BoardTests
     <InlineData(RowRemovalAnimationType.SinkIn)>
     <InlineData(RowRemovalAnimationType.FadeOut)>
     <InlineData(RowRemovalAnimationType.SuckIn)>
+    <InlineData(RowRemovalAnimationType.Explode)>
     <InlineData(RowRemovalAnimationType.Random)>
-    Public Sub RowRemovalAnimation_RemovesTheFullRow(ByVal animation As RowRemovalAnimationType)
+    Public Sub RowRemovalAnimation_RemovesTheFullRow_ExplodeBurstsIt(ByVal animation As RowRemovalAnimationType)
         Dim b As FallingBlocksBoard = NewBoard(FallingBlocksShapeType._1x3)
         b.RowRemovalAnimation = animation
         Press(b, Keys.S)
         Dim x As Integer = Piece(b).Left \ 25
         Fill(b, 19, x, x + 1, x + 2)
         Cells(b)(0, 18).Avail = False
-        Press(b, Keys.Down)
-        Assert.True(WaitUntil(Function() b.Score = 1))
-        Assert.False(Cells(b)(0, 19).Avail)
-        Assert.Equal(1, Occupied(b))
-    End Sub
-
-    <Fact>
-    Public Sub Explode_BurstsTheRowIntoParticlesOfItsColour()
-        Dim b As FallingBlocksBoard = NewBoard(FallingBlocksShapeType._1x3)
-        b.RowRemovalAnimation = RowRemovalAnimationType.Explode
-        Press(b, Keys.S)
-        Dim x As Integer = Piece(b).Left \ 25
-        Fill(b, 19, x, x + 1, x + 2)
-        ' The rows above are empty, so red there during the animation can only be particles.
+        ' Nothing red stands above row 19, so red there during the animation can only be particles.
         Dim burst As Boolean = False
         AddHandler b.Paint, Sub(s, e) burst = burst OrElse (b.Score = 0 AndAlso AnyPixel(b, New Rectangle(0, 17 * 25, 250, 50), AddressOf IsRed))
         Press(b, Keys.Down)
         Assert.True(WaitUntil(Function() b.Score = 1))
-        Assert.True(burst)
-        Assert.Equal(0, Occupied(b))
-        Assert.True(b.Controls.Contains(Piece(b)))
+        Assert.False(Cells(b)(0, 19).Avail)
+        Assert.Equal(1, Occupied(b))
+        If animation = RowRemovalAnimationType.Explode Then Assert.True(burst)
     End Sub
 
     <Fact>

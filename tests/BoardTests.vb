@@ -151,6 +151,13 @@ Public Class BoardTests
         Assert.False(WaitUntil(Function() p.Top > 0, 500))
         Press(b, Keys.Space)
         Assert.True(WaitUntil(Function() p.Top > 0))
+        ' In smooth mode a pause right after a drop holds the landing too.
+        b.SmoothAnimation = True
+        Press(b, Keys.Down)
+        Press(b, Keys.Space)
+        Assert.False(WaitUntil(Function() Piece(b) IsNot p, 500))
+        Press(b, Keys.Space)
+        Assert.True(WaitUntil(Function() Piece(b) IsNot p))
     End Sub
 
     <Fact>

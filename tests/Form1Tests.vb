@@ -96,8 +96,13 @@ Public Class Form1Tests
         Dim b As FallingBlocksBoard = BoardOf(f)
         Find(Of CheckBox)(f, "cbObstacle").Checked = True
         Find(Of RadioButton)(f, "rbExplode").Checked = True
-        Press(b, Keys.S)
         Dim white As Func(Of Cell, Boolean) = Function(c) Not c.Avail AndAlso c.CellColor = Color.White
+        ' Boards of 11 rows or fewer take their obstacles as low as they fit.
+        For Each n As Integer In {11, 10, 21}
+            b.FallingBlocksRows = n
+            Assert.True(Cells(b).Cast(Of Cell)().Any(white))
+        Next
+        Press(b, Keys.S)
         Dim rows As List(Of Integer) = Cells(b).Cast(Of Cell)().Where(white).Select(Function(c) c.CellPoint.Y).Distinct().ToList()
         Assert.NotEmpty(rows)
         For Each y As Integer In rows

@@ -53,10 +53,13 @@ Public Class LibraryTests
             {FallingBlocksShapeType.Z, New Size(3, 2)}, {FallingBlocksShapeType.J, New Size(3, 3)}}
         Assert.Equal(sizes.Count, [Enum].GetValues(GetType(FallingBlocksShapeType)).Length)
         Dim s As New FallingBlocksShape()
+        Assert.NotEqual(Point.Empty, Field(s, "FallingBlocksPivot"))
         For Each kv As KeyValuePair(Of FallingBlocksShapeType, Size) In sizes
             s.ShapeType = kv.Key
             Assert.Equal(New Size(kv.Value.Width * 25, kv.Value.Height * 25), s.Size)
         Next
+        ' The pivot comes with the type: J turns around its middle cell.
+        Assert.Equal(New Point(1, 1), Field(s, "FallingBlocksPivot"))
         s.BlockSize = 10
         Assert.Equal(New Size(45, 45), s.Size)
         s.BlockSize = 50

@@ -604,10 +604,11 @@ Public Class FallingBlocksBoard
         If _gameactive = False Then Return
 
         _gamepaused = Not _gamepaused
-        ' In smooth mode the fall is driven by timer2, so that is the timer paused and
-        ' resumed.
+        ' In smooth mode either timer may hold the turn, so both stop. On resume timer1 takes
+        ' it back on a whole cell and timer2 between cells.
         If _smoothanimation Then
-            timer2.Enabled = Not _gamepaused
+            timer1.Enabled = Not _gamepaused AndAlso _ts.Top Mod _blocksize = 0
+            timer2.Enabled = Not _gamepaused AndAlso Not timer1.Enabled
         Else
             timer1.Enabled = Not _gamepaused
         End If
@@ -757,9 +758,9 @@ Public Class FallingBlocksBoard
 
             ts = FallingBlocksShape.CreateShape(_types(blocktype), _blocksize, CellShape)
             ' Obstacle positions: columns 1..Width-4 and rows 8..Height-4. With 20 rows, y =
-            ' random Mod 9 + 8, which gives 8..16.
+            ' random Mod 9 + 8, which gives 8..16. With 11 rows or fewer, the row is Height-4.
             x = random.Next(1000) Mod (_size.Width - 4) + 1
-            y = random.Next(1000) Mod (_size.Height - 7 - 4) + 1 + 7
+            y = random.Next(1000) Mod Math.Max(_size.Height - 7 - 4, 1) + Math.Min(1 + 7, _size.Height - 4)
             ts._color = Color.White
             ts._fillcolor = Color.FromArgb(200, 200, 200, 200)
             ts.Location = New Point(_blocksize * x, _blocksize * y)
@@ -843,6 +844,7 @@ Public Class FallingBlocksBoard
             g1.DrawLine(pen, 0, y, width, y)
             y += inetervaly
         End While
+        pen.Dispose()
     End Sub
     ''' <summary>
     ''' Checks if player has lost the game
@@ -1050,7 +1052,9 @@ Public Class FallingBlocksBoard
                             brush.CenterColor = cell.CellColor
                             brush.SurroundColors = New Color() {cell.CellFillColor}
                             g.FillPath(brush, path)
-                            g.DrawPath(New Pen(cell.CellFillColor, 1), path)
+                            Dim pen As New Pen(cell.CellFillColor, 1)
+                            g.DrawPath(pen, path)
+                            pen.Dispose()
                             brush.Dispose()
                             path.Dispose()
                         End If
@@ -1064,6 +1068,7 @@ Public Class FallingBlocksBoard
     Private Sub DrawBoard()
 
         '******************Now draw the blocks pasted on board
+        _baseimage.Dispose()
         _baseimage = DirectCast(_cleanbase.Clone, Image)
         Dim g1_0 As Graphics = Graphics.FromImage(_baseimage)
         DrawGridLines(g1_0, _baseimage.Width, _baseimage.Height, _blocksize, _blocksize)
@@ -1092,7 +1097,9 @@ Public Class FallingBlocksBoard
                 brush.CenterColor = cell.CellColor
                 brush.SurroundColors = New Color() {cell.CellFillColor}
                 g.FillPath(brush, path)
-                g.DrawPath(New Pen(cell.CellFillColor, 1), path)
+                Dim pen As New Pen(cell.CellFillColor, 1)
+                g.DrawPath(pen, path)
+                pen.Dispose()
                 brush.Dispose()
                 path.Dispose()
 
@@ -1255,7 +1262,9 @@ Public Class FallingBlocksBoard
             brush.CenterColor = Color.FromArgb(alpha, CInt(cell.CellColor.R), CInt(cell.CellColor.G), CInt(cell.CellColor.B))
             brush.SurroundColors = New Color() {Color.FromArgb(alpha, CInt(cell.CellFillColor.R), CInt(cell.CellFillColor.G), CInt(cell.CellFillColor.B))}
             g.FillPath(brush, path)
-            g.DrawPath(New Pen(Color.FromArgb(alpha, CInt(cell.CellFillColor.R), CInt(cell.CellFillColor.G), CInt(cell.CellFillColor.B)), 1), path)
+            Dim pen As New Pen(Color.FromArgb(alpha, CInt(cell.CellFillColor.R), CInt(cell.CellFillColor.G), CInt(cell.CellFillColor.B)), 1)
+            g.DrawPath(pen, path)
+            pen.Dispose()
             brush.Dispose()
             path.Dispose()
 
@@ -1613,7 +1622,7 @@ Public Class FallingBlocksBoard
             If _wr > _gr Then
                 _ar = CSng(_toim.Width) / (_maxwidth)
                 _toh = CInt(Fix(_ar * (_maxheight)))
-                _tow = _maxwidth
+                _tow = _toim.Width
                 _offyfrom = CInt(Fix((_toim.Height - (_ar * (_maxheight))) / 2))
                 _offxfrom = 0
             Else

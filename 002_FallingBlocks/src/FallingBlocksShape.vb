@@ -81,6 +81,7 @@ Partial Public Class FallingBlocksShape
             Dim f As FallingBlocksShape = CreateShape(_shapetype, _blocksize, _blockshape)
 
             _points = f._points
+            _pivot = f._pivot
             _shapesize = f._shapesize
 
             Me.Size = New Size(_blocksize * _shapesize.Width, _blocksize * _shapesize.Height)
@@ -195,6 +196,7 @@ Partial Public Class FallingBlocksShape
         ' Going through the property, not the field, also derives _fillcolor.
         Me.FallingBlocksColor = f.FallingBlocksColor
         _points = f._points
+        _pivot = f._pivot
         Me.BackColor = Color.Transparent
 
         ' This call is required by the Windows Form Designer.
@@ -399,7 +401,9 @@ Partial Public Class FallingBlocksShape
 
             g.FillPath(br, path)
 
-            g.DrawPath(New Pen(_fillcolor, 1), path)
+            Dim pen As New Pen(_fillcolor, 1)
+            g.DrawPath(pen, path)
+            pen.Dispose()
 
             br.Dispose()
             path.Dispose()

@@ -182,9 +182,9 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub Tooltip_HoveringTheFormTellsHowToStartAndStop()
+    Public Sub Tooltip_HoveringTheBoardTellsHowToStartAndStop()
         Dim f As TestFallingBlocks.Form1 = OpenForm1()
-        Raise(f, "OnMouseHover", EventArgs.Empty)
+        Raise(BoardOf(f), "OnMouseHover", EventArgs.Empty)
         Dim tip As Control = CType(Field(Field(f, "toolTip1"), "tooltip_window"), Control)
         Assert.Equal("Click to start/stop game", tip.Text)
         Assert.True(tip.Visible)

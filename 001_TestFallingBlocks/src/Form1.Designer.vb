@@ -14,7 +14,7 @@ Partial Class Form1
 	'Required by the Windows Form Designer
 	Private components As System.ComponentModel.IContainer
 
-    Private fallingblocksShapeBoard2 As FallingBlocks.FallingBlocksBoard
+    Private WithEvents fallingblocksShapeBoard2 As FallingBlocks.FallingBlocksBoard
     Private fallingblocksShapeShape6 As FallingBlocks.FallingBlocksShape
     Private fallingblocksShapeShape7 As FallingBlocks.FallingBlocksShape
     Private fallingblocksShapeShape8 As FallingBlocks.FallingBlocksShape

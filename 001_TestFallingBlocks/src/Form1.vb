@@ -193,7 +193,7 @@ Public Class Form1
     Public Shared Function mciGetErrorString(ByVal errCode As Integer, ByVal errMsg As System.Text.StringBuilder, ByVal buflen As Integer) As Integer
     End Function
 
-    Private Sub fallingblocksShapeBoard2_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseHover
+    Private Sub fallingblocksShapeBoard2_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles fallingblocksShapeBoard2.MouseHover
         toolTip1.Show("Click to start/stop game", fallingblocksShapeBoard2, 3000)
     End Sub
 

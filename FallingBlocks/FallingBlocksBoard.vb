@@ -456,75 +456,75 @@ Public Class FallingBlocksBoard
             ' Sounds are loaded once, from the application folder. A missing file still adds
             ' an entry, with Player left as Nothing, so GetSoundPlayer returns Nothing for it
             ' and callers skip playback.
-            Dim open_file As String = Application.StartupPath
+            Dim soundfolder As String = Application.StartupPath
             Dim _animations As AnimationType() = DirectCast([Enum].GetValues(GetType(AnimationType)), AnimationType())
             For i As Integer = 0 To _animations.Length - 1
                 Dim sp As New FallingBlocksSoundPlayer
                 Select Case _animations(i)
                     Case AnimationType.Blink
                         sp.Animationtype = AnimationType.Blink
-                        If Not IO.File.Exists(open_file + "\Blink.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\Blink.mp3", "Blink")
+                        If Not IO.File.Exists(soundfolder + "\Blink.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\Blink.mp3", "Blink")
 
                     Case AnimationType.Explode
                         sp.Animationtype = AnimationType.Explode
-                        If Not IO.File.Exists(open_file + "\Explode.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\Explode.mp3", "Explode")
+                        If Not IO.File.Exists(soundfolder + "\Explode.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\Explode.mp3", "Explode")
 
                     Case AnimationType.FadeOut
                         sp.Animationtype = AnimationType.FadeOut
-                        If Not IO.File.Exists(open_file + "\FadeOut.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\FadeOut.mp3", "FadeOut")
+                        If Not IO.File.Exists(soundfolder + "\FadeOut.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\FadeOut.mp3", "FadeOut")
 
                     Case AnimationType.SinkIn
                         sp.Animationtype = AnimationType.SinkIn
-                        If Not IO.File.Exists(open_file + "\SinkIn.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\SinkIn.mp3", "SinkIn")
+                        If Not IO.File.Exists(soundfolder + "\SinkIn.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\SinkIn.mp3", "SinkIn")
 
                     Case AnimationType.SlideOff
                         sp.Animationtype = AnimationType.SlideOff
-                        If Not IO.File.Exists(open_file + "\SlideOff.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\SlideOff.mp3", "SlideOff")
+                        If Not IO.File.Exists(soundfolder + "\SlideOff.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\SlideOff.mp3", "SlideOff")
 
                     Case AnimationType.SuckIn
                         sp.Animationtype = AnimationType.SuckIn
-                        If Not IO.File.Exists(open_file + "\SuckIn.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\SuckIn.mp3", "SuckIn")
+                        If Not IO.File.Exists(soundfolder + "\SuckIn.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\SuckIn.mp3", "SuckIn")
 
                     Case AnimationType.Left
                         sp.Animationtype = AnimationType.Left
-                        If Not IO.File.Exists(open_file + "\Left.wav") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\Left.wav", "Left")
+                        If Not IO.File.Exists(soundfolder + "\Left.wav") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\Left.wav", "Left")
 
                     Case AnimationType.Right
                         sp.Animationtype = AnimationType.Right
-                        If Not IO.File.Exists(open_file + "\Right.wav") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\Right.wav", "Right")
+                        If Not IO.File.Exists(soundfolder + "\Right.wav") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\Right.wav", "Right")
 
                     Case AnimationType.Rotate
                         sp.Animationtype = AnimationType.Rotate
-                        If Not IO.File.Exists(open_file + "\Rotate.wav") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\Rotate.wav", "Rotate")
+                        If Not IO.File.Exists(soundfolder + "\Rotate.wav") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\Rotate.wav", "Rotate")
 
                     Case AnimationType.FastDown
                         sp.Animationtype = AnimationType.FastDown
-                        If Not IO.File.Exists(open_file + "\FastDown.wav") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\FastDown.wav", "FastDown")
+                        If Not IO.File.Exists(soundfolder + "\FastDown.wav") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\FastDown.wav", "FastDown")
 
                     Case AnimationType.EndGame
                         sp.Animationtype = AnimationType.EndGame
-                        If Not IO.File.Exists(open_file + "\EndGame.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\EndGame.mp3", "EndGame")
+                        If Not IO.File.Exists(soundfolder + "\EndGame.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\EndGame.mp3", "EndGame")
 
                     Case AnimationType.Pause
                         sp.Animationtype = AnimationType.Pause
-                        If Not IO.File.Exists(open_file + "\Pause.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\Pause.mp3", "Pause")
+                        If Not IO.File.Exists(soundfolder + "\Pause.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\Pause.mp3", "Pause")
 
                     Case AnimationType.[Error]
                         sp.Animationtype = AnimationType.Error
-                        If Not IO.File.Exists(open_file + "\Error.mp3") Then Exit Select
-                        sp.Player = New MciPlayer(open_file + "\Error.mp3", "Error")
+                        If Not IO.File.Exists(soundfolder + "\Error.mp3") Then Exit Select
+                        sp.Player = New MciPlayer(soundfolder + "\Error.mp3", "Error")
                 End Select
                 _sndplayers.Add(sp)
             Next i
@@ -532,7 +532,7 @@ Public Class FallingBlocksBoard
 
         ' When a game is restarted over a filled board, the old cells are faded out and shown
         ' for a second. initBoard, below, then clears them.
-        If _firstrun = False AndAlso GetNumCellAvail(-1) > 0 Then
+        If _firstrun = False AndAlso GetNumCellsFilled(-1) > 0 Then
             _gameover = False
             DrawBoard()
             Refresh()
@@ -708,10 +708,9 @@ Public Class FallingBlocksBoard
     End Sub
 
     ''' <summary>
-    ''' Despite the name, this counts occupied cells (Avail = False). A row of -1 counts every
-    ''' row.
+    ''' Counts occupied cells (Avail = False). A row of -1 counts every row.
     ''' </summary>
-    Private Function GetNumCellAvail(ByVal rowno As Integer) As Integer
+    Private Function GetNumCellsFilled(ByVal rowno As Integer) As Integer
         Dim num As Integer = 0
 
         For y As Integer = 0 To _size.Height - 1
@@ -828,7 +827,7 @@ Public Class FallingBlocksBoard
         End If
     End Sub
     'draw gridlines
-    Private Sub DrawGridLines(ByVal g1 As Graphics, ByVal width As Integer, ByVal height As Integer, ByVal intervalx As Integer, ByVal inetervaly As Integer)
+    Private Sub DrawGridLines(ByVal g1 As Graphics, ByVal width As Integer, ByVal height As Integer, ByVal intervalx As Integer, ByVal intervaly As Integer)
         If _showgrid = False Then Return
         ' A dash pattern of 1 on and 2 off, in pen-width units.
         Dim intervals As Single() = New Single(3) {1, 2, 1, 2}
@@ -842,7 +841,7 @@ Public Class FallingBlocksBoard
         Dim y As Integer = 0
         While y < height
             g1.DrawLine(pen, 0, y, width, y)
-            y += inetervaly
+            y += intervaly
         End While
         pen.Dispose()
     End Sub
@@ -977,22 +976,22 @@ Public Class FallingBlocksBoard
     Private Function CheckRow() As Integer
         ' Scans from the bottom row up and returns the first row with no free cell, so the
         ' lowest full row is removed first.
-        Dim bFleg As Boolean
+        Dim bFull As Boolean
         Dim y As Integer = _size.Height - 1
 
         While y >= 0
             'check if row is full
-            bFleg = True
+            bFull = True
             For x As Integer = 0 To _size.Width - 1
 
                 If _cells(x, y).Avail Then
-                    bFleg = False
+                    bFull = False
                     Exit For
                 End If
 
             Next
             'if full, return it...
-            If bFleg Then
+            If bFull Then
                 Return y
             Else
                 y -= 1
@@ -1070,15 +1069,15 @@ Public Class FallingBlocksBoard
         '******************Now draw the blocks pasted on board
         _baseimage.Dispose()
         _baseimage = DirectCast(_cleanbase.Clone, Image)
-        Dim g1_0 As Graphics = Graphics.FromImage(_baseimage)
-        DrawGridLines(g1_0, _baseimage.Width, _baseimage.Height, _blocksize, _blocksize)
+        Dim g1 As Graphics = Graphics.FromImage(_baseimage)
+        DrawGridLines(g1, _baseimage.Width, _baseimage.Height, _blocksize, _blocksize)
         ' Draw scores
-        g1_0.SmoothingMode = SmoothingMode.AntiAlias
-        g1_0.DrawString("Score:" & _score, _
+        g1.SmoothingMode = SmoothingMode.AntiAlias
+        g1.DrawString("Score:" & _score, _
                            New Font("Arial", 12, FontStyle.Bold), _
                      New SolidBrush(_textcolor), _
                         New Point(5, 5))
-        g1_0.Dispose()
+        g1.Dispose()
         ' Copies _baseimage onto the visible BackgroundImage, and the settled cells are then
         ' drawn on top. The order matters: drawing the cells first would let the copy hide
         ' them.
@@ -1273,10 +1272,10 @@ Public Class FallingBlocksBoard
 
     ''End
     Private Sub SinkIn(ByVal rowno As Integer, ByVal speed As Integer)
-        ' The arrays are sized from GetNumCellAvail with the same row filter that GetCellRects
+        ' The arrays are sized from GetNumCellsFilled with the same row filter that GetCellRects
         ' uses, so both see the same number of occupied cells. A row with no cells returns
         ' early.
-        Dim n As Integer = GetNumCellAvail(rowno)
+        Dim n As Integer = GetNumCellsFilled(rowno)
         If n <= 0 Then Return
 
         Dim img As Image = DirectCast(BackgroundImage.Clone, Image)
@@ -1305,7 +1304,7 @@ Public Class FallingBlocksBoard
         g.Dispose()
     End Sub
     Private Sub SlideOff(ByVal rowno As Integer, ByVal speed As Integer)
-        Dim n As Integer = GetNumCellAvail(rowno)
+        Dim n As Integer = GetNumCellsFilled(rowno)
         If n <= 0 Then Return
         Dim rects As Rectangle() = New Rectangle(n - 1) {}
         Dim cells As Cell() = New Cell(n - 1) {}
@@ -1329,7 +1328,7 @@ Public Class FallingBlocksBoard
         g.Dispose()
     End Sub
     Private Sub Explode(ByVal rowno As Integer)
-        Dim n As Integer = GetNumCellAvail(rowno)
+        Dim n As Integer = GetNumCellsFilled(rowno)
         If n <= 0 Then Return
         Dim rects As Rectangle() = New Rectangle(n - 1) {}
         Dim cells As Cell() = New Cell(n - 1) {}
@@ -1364,7 +1363,7 @@ Public Class FallingBlocksBoard
         g.Dispose()
     End Sub
     Private Sub SuckIn(ByVal rowno As Integer)
-        Dim n As Integer = GetNumCellAvail(rowno)
+        Dim n As Integer = GetNumCellsFilled(rowno)
         If n <= 0 Then Return
         Dim rects As Rectangle() = New Rectangle(n - 1) {}
         Dim cells As Cell() = New Cell(n - 1) {}
@@ -1385,7 +1384,7 @@ Public Class FallingBlocksBoard
         g.Dispose()
     End Sub
     Private Sub FadeOff(ByVal rowno As Integer)
-        Dim n As Integer = GetNumCellAvail(rowno)
+        Dim n As Integer = GetNumCellsFilled(rowno)
         If n <= 0 Then Return
         Dim rects As Rectangle() = New Rectangle(n - 1) {}
         Dim cells As Cell() = New Cell(n - 1) {}
@@ -1405,7 +1404,7 @@ Public Class FallingBlocksBoard
         g.Dispose()
     End Sub
     Private Sub BlinkRow(ByVal row As Integer)
-        If GetNumCellAvail(row) <= 0 Then Return
+        If GetNumCellsFilled(row) <= 0 Then Return
         Dim img As Image = DirectCast(BackgroundImage.Clone, Image)
         Dim g As Graphics = Graphics.FromImage(BackgroundImage)
         If SoundOn Then
@@ -1475,7 +1474,7 @@ Public Class FallingBlocksBoard
             End Select
 
             ' The row is removed only after its animation has finished. The animations read
-            ' the row's cells through GetNumCellAvail and GetCellRects.
+            ' the row's cells through GetNumCellsFilled and GetCellRects.
             animation = _rowremovalanimation  'reset
             RemoveRow(rno)
             _score += 1

@@ -38,7 +38,7 @@ Partial Class Form1
     Private WithEvents tbTetrisDelay As System.Windows.Forms.TrackBar
     Private WithEvents rbTriangle As System.Windows.Forms.RadioButton
     Private fallingBlocksShape1 As FallingBlocks.FallingBlocksShape
-    Private WithEvents rbSuchIn As System.Windows.Forms.RadioButton
+    Private WithEvents rbSuckIn As System.Windows.Forms.RadioButton
     Private WithEvents rbExplode As System.Windows.Forms.RadioButton
     Private WithEvents rbRandom As System.Windows.Forms.RadioButton
     Private WithEvents cbGridLines As System.Windows.Forms.CheckBox
@@ -62,7 +62,7 @@ Partial Class Form1
         Me.gbRowAnimation = New System.Windows.Forms.GroupBox()
         Me.rbRandom = New System.Windows.Forms.RadioButton()
         Me.rbExplode = New System.Windows.Forms.RadioButton()
-        Me.rbSuchIn = New System.Windows.Forms.RadioButton()
+        Me.rbSuckIn = New System.Windows.Forms.RadioButton()
         Me.rbFadeOut = New System.Windows.Forms.RadioButton()
         Me.rbSinkIn = New System.Windows.Forms.RadioButton()
         Me.rbSlideOff = New System.Windows.Forms.RadioButton()
@@ -168,7 +168,7 @@ Partial Class Form1
         '
         Me.gbRowAnimation.Controls.Add(Me.rbRandom)
         Me.gbRowAnimation.Controls.Add(Me.rbExplode)
-        Me.gbRowAnimation.Controls.Add(Me.rbSuchIn)
+        Me.gbRowAnimation.Controls.Add(Me.rbSuckIn)
         Me.gbRowAnimation.Controls.Add(Me.rbFadeOut)
         Me.gbRowAnimation.Controls.Add(Me.rbSinkIn)
         Me.gbRowAnimation.Controls.Add(Me.rbSlideOff)
@@ -198,13 +198,13 @@ Partial Class Form1
         Me.rbExplode.TabIndex = 5
         Me.rbExplode.Text = "Explode"
         '
-        'rbSuchIn
+        'rbSuckIn
         '
-        Me.rbSuchIn.Location = New System.Drawing.Point(16, 120)
-        Me.rbSuchIn.Name = "rbSuchIn"
-        Me.rbSuchIn.Size = New System.Drawing.Size(104, 24)
-        Me.rbSuchIn.TabIndex = 4
-        Me.rbSuchIn.Text = "Suck In"
+        Me.rbSuckIn.Location = New System.Drawing.Point(16, 120)
+        Me.rbSuckIn.Name = "rbSuckIn"
+        Me.rbSuckIn.Size = New System.Drawing.Size(104, 24)
+        Me.rbSuckIn.TabIndex = 4
+        Me.rbSuckIn.Text = "Suck In"
         '
         'rbFadeOut
         '

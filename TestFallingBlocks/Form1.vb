@@ -53,7 +53,7 @@ Public Class Form1
 	''' in steps of 100 and starts at 800, but the board starts at 500, so the two only match after
 	''' the first move.
 	''' </summary>
-	Private Sub tbTetrisDelay_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbTetrisDelay.Scroll
+	Private Sub tbTetrisDelay_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbTetrisDelay.Scroll
 		fallingblocksShapeBoard2.FallingBlocksDelay = tbTetrisDelay.Value
 		fallingblocksShapeBoard2.FallingBlocksSetFocus()
 	End Sub
@@ -121,8 +121,8 @@ Public Class Form1
 		fallingblocksShapeBoard2.FallingBlocksSetFocus()
 	End Sub
 
-	Private Sub rbSuckIn_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbSuchIn.CheckedChanged
-		If rbSuchIn.Checked Then
+	Private Sub rbSuckIn_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbSuckIn.CheckedChanged
+		If rbSuckIn.Checked Then
 			fallingblocksShapeBoard2.RowRemovalAnimation = RowRemovalAnimationType.SuckIn
 		End If
 		fallingblocksShapeBoard2.FallingBlocksSetFocus()

@@ -742,8 +742,6 @@ Public Class FallingBlocksBoard
         Dim numTypes As Integer = 0
         Dim blocktype As Integer = 0
         Dim random As New Random
-        numTypes = 0
-        blocktype = 0
         Dim noofobstacles As Integer = _obstaclenum
         Dim _types As FallingBlocksShapeType() = DirectCast([Enum].GetValues(GetType(FallingBlocksShapeType)), FallingBlocksShapeType())
         Dim ts As FallingBlocksShape = Nothing
@@ -1151,8 +1149,6 @@ Public Class FallingBlocksBoard
         Dim blocktype As Integer = 0
         Dim x As Integer
         Dim random As New Random
-        numTypes = 0
-        blocktype = 0
 
         Dim _shape As FallingBlocksShape
         ' arrShape holds the FallingBlocksShape children found when the control was created,
@@ -1167,7 +1163,7 @@ Public Class FallingBlocksBoard
         Else
             numTypes = arrShape.Count
             blocktype = random.Next(1000) Mod numTypes
-            Dim tmpshape As FallingBlocksShape = DirectCast(arrShape.ToArray()(blocktype), FallingBlocksShape)
+            Dim tmpshape As FallingBlocksShape = DirectCast(arrShape(blocktype), FallingBlocksShape)
             _shape = FallingBlocksShape.CreateShape(tmpshape.ShapeType, tmpshape.BlockSize, CellShape)
             _shape.FallingBlocksColor = tmpshape.FallingBlocksColor
         End If
@@ -1258,10 +1254,10 @@ Public Class FallingBlocksBoard
             If _blocksize + delta <= 2 Then delta = 2 - _blocksize
             FallingBlocksShape.UpdatePath(path, sx, sy, cell.CellPoint.X, cell.CellPoint.Y, _cellshape, _blocksize, _blocksize + delta)
             Dim brush As New PathGradientBrush(path)
-            brush.CenterColor = Color.FromArgb(alpha, CInt(cell.CellColor.R), CInt(cell.CellColor.G), CInt(cell.CellColor.B))
-            brush.SurroundColors = New Color() {Color.FromArgb(alpha, CInt(cell.CellFillColor.R), CInt(cell.CellFillColor.G), CInt(cell.CellFillColor.B))}
+            brush.CenterColor = Color.FromArgb(alpha, cell.CellColor.R, cell.CellColor.G, cell.CellColor.B)
+            brush.SurroundColors = New Color() {Color.FromArgb(alpha, cell.CellFillColor.R, cell.CellFillColor.G, cell.CellFillColor.B)}
             g.FillPath(brush, path)
-            Dim pen As New Pen(Color.FromArgb(alpha, CInt(cell.CellFillColor.R), CInt(cell.CellFillColor.G), CInt(cell.CellFillColor.B)), 1)
+            Dim pen As New Pen(Color.FromArgb(alpha, cell.CellFillColor.R, cell.CellFillColor.G, cell.CellFillColor.B), 1)
             g.DrawPath(pen, path)
             pen.Dispose()
             brush.Dispose()
@@ -1335,7 +1331,7 @@ Public Class FallingBlocksBoard
         Dim oimg As Image = DirectCast(BackgroundImage.Clone, Image)
         Dim g As Graphics = Graphics.FromImage(BackgroundImage)
         GetCellRects(cells, rects, rowno)
-        'ENHANCEMENT-----For particle explosion
+        ' A particle burst for each cell
         Dim psExpl(n - 1) As ParticlesSystem
         For i As Integer = 0 To n - 1
             psExpl(i) = New PSExplosion(New Vector(rects(i).X + _blocksize \ 2, rects(i).Y + _blocksize \ 2, 100), cells(i).CellColor)
@@ -1351,7 +1347,7 @@ Public Class FallingBlocksBoard
             ' this is fine for the top and bottom rows.
             PaintRowImage(g, oimg, rowno - 1)
             PaintRowImage(g, oimg, rowno + 1)
-            'ENHANCEMENT---Update and Draw particle explosion
+            ' Update and draw each burst
             For i As Integer = 0 To n - 1
                 If psExpl(i).Update() Then
                     psExpl(i).Draw(g)
@@ -1428,8 +1424,6 @@ Public Class FallingBlocksBoard
 
     Private Sub CheckLines(ByVal ts As FallingBlocksShape)
 
-        Dim rowstoremove As Integer = -1
-        rowstoremove = 0
         Dim animation As RowRemovalAnimationType = _rowremovalanimation
         Dim rno As Integer = CheckRow()
 
@@ -1446,7 +1440,7 @@ Public Class FallingBlocksBoard
                     Dim numTypes As Integer = _types.Length
                     Dim _random As New Random
                     Dim _pickedanimation = _random.Next(numTypes)
-                    While DirectCast(_types(_pickedanimation), [Enum]).Equals(DirectCast(RowRemovalAnimationType.Random, [Enum]))
+                    While _types(_pickedanimation) = RowRemovalAnimationType.Random
                         _pickedanimation = _random.Next(numTypes)
                     End While
                     animation = _types(_pickedanimation)
@@ -1479,7 +1473,6 @@ Public Class FallingBlocksBoard
             RemoveRow(rno)
             _score += 1
             DrawBoard()
-            rowstoremove += 1
 
             rno = CheckRow()
 
@@ -1642,7 +1635,7 @@ Public Class FallingBlocksBoard
             _g.Dispose()
         End If
 
-        Return DirectCast(_newImage, Image)
+        Return _newImage
     End Function
 
 #End Region

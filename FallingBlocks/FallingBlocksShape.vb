@@ -108,7 +108,6 @@ Partial Public Class FallingBlocksShape
                 Dim r As Integer = 0
                 Dim g As Integer = 0
                 Dim b As Integer = 0
-                Dim a As Integer = _color.ToArgb
 
                 Try
                     r = _color.R

@@ -194,7 +194,7 @@ Public Class Form1
     End Function
 
     Private Sub fallingblocksShapeBoard2_MouseHover(ByVal sender As Object, ByVal e As System.EventArgs) Handles fallingblocksShapeBoard2.MouseHover
-        toolTip1.Show("Click to start/stop game", fallingblocksShapeBoard2, 3000)
+        toolTip1.Show("Click to start/stop game", fallingblocksShapeBoard2, fallingblocksShapeBoard2.PointToClient(MousePosition) + New Size(0, SystemInformation.CursorSize.Height), 3000)
     End Sub
 
     <DllImport("winmm.dll", EntryPoint:="mciSendString")> _

@@ -184,9 +184,11 @@ Public Class Form1Tests
     <Fact>
     Public Sub Tooltip_HoveringTheBoardTellsHowToStartAndStop()
         Dim f As TestFallingBlocks.Form1 = OpenForm1()
+        Cursor.Position = BoardOf(f).PointToScreen(New Point(100, 100))
         Raise(BoardOf(f), "OnMouseHover", EventArgs.Empty)
         Dim tip As Control = CType(Field(Field(f, "toolTip1"), "tooltip_window"), Control)
         Assert.Equal("Click to start/stop game", tip.Text)
         Assert.True(tip.Visible)
+        Assert.False(tip.Bounds.Contains(Cursor.Position))
     End Sub
 End Class
